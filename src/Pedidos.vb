@@ -42,6 +42,7 @@ Public Class Pedidos
 
         cmdPedido = New SqlCommand
         cmdPedido.Connection = intCon
+        cmdPedido.Transaction = sqlTran
         cmdPedido.CommandText = strUpdate
         dblFolio = 0
 
@@ -56,6 +57,8 @@ Public Class Pedidos
         End Try
 
         strFolio = "N" & intSuc.ToString.Trim.PadLeft(3, "0") & dblFolio.ToString.Trim.PadLeft(5, "0")
+        sqlTran.Commit()
+        intCon.Close()
 
         Return 1
 

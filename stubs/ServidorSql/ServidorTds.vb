@@ -90,6 +90,11 @@ Public Class ServidorTds
         Do
             If Not Lee(encabezado) Then Return Nothing
             tipo = encabezado(0)
+            ' A pooled connection used again comes with the reset flag: its open transaction ends.
+            If (encabezado(1) And 8) <> 0 AndAlso trnSqlite IsNot Nothing Then
+                trnSqlite.Rollback()
+                trnSqlite = Nothing
+            End If
             Dim cuerpo(encabezado(2) * 256 + encabezado(3) - 9) As Byte
             If Not Lee(cuerpo) Then Return Nothing
             mensaje.Write(cuerpo, 0, cuerpo.Length)
