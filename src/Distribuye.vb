@@ -34,10 +34,10 @@ Public Class Distribuye
 
     Private Sub GeneraNewArchivo(ByVal strFile As String, ByVal strCommand As String, ByVal strDestino As String)
 
-        Dim objWrite As New System.IO.StreamWriter(strFile)
+        Dim objWrite As New System.IO.StreamWriter(strFile & ".tmp")
         objWrite.WriteLine(strCommand)
         objWrite.Close()
 
-        System.IO.File.Move(System.IO.Directory.GetCurrentDirectory & "\" & strFile, strDestino)
+        System.IO.File.Move(System.IO.Directory.GetCurrentDirectory & "\" & strFile & ".tmp", strDestino)
     End Sub
 End Class
