@@ -2,9 +2,13 @@
 ' library's SqlClient sends (PRELOGIN answered "encryption not supported", LOGIN7, SQL batches,
 ' sp_executesql RPCs, transaction-manager requests) and hands the SQL on to SQLite
 ' (Mono.Data.Sqlite), after turning the T-SQL that the library writes into SQLite's.
-' Start: mono ServidorSql.exe PORT DATABASE-FILE (port 0 takes a free one).
+' Start: mono ServidorSql.exe PORT DATABASE-FILE [SCRIPT...] (port 0 takes a free one); each
+' T-SQL script named after the database file is run on it first.
 Public Module Programa
     Public Sub Main(ByVal args As String())
+        For i As Integer = 2 To args.Length - 1
+            ServidorTds.Carga(args(1), File.ReadAllText(args(i)))
+        Next
         Console.WriteLine("ServidorSql en 127.0.0.1," & ServidorTds.Inicia(CInt(args(0)), args(1)))
         Threading.Thread.Sleep(Threading.Timeout.Infinite)
     End Sub
@@ -22,6 +26,14 @@ Public Class ServidorTds
     Private Sub New(ByVal strBase As String, ByVal cliente As TcpClient)
         red = cliente.GetStream()
         conSqlite = New SqliteConnection("Data Source=" & strBase & ";Version=3;Default Timeout=10")
+    End Sub
+
+    ' Runs a T-SQL script on the database file, in SQLite's words.
+    Public Shared Sub Carga(ByVal strBase As String, ByVal strScript As String)
+        Using con As New SqliteConnection("Data Source=" & strBase & ";Version=3"), cmd As New SqliteCommand(Traduce(strScript), con)
+            con.Open()
+            cmd.ExecuteNonQuery()
+        End Using
     End Sub
 
     ' Listens on 127.0.0.1 and serves each client on a thread of its own; gives the port.
