@@ -27,7 +27,8 @@ Public Class ServidorSoap
                 While escucha.IsListening
                     Try
                         Atiende(escucha.GetContext(), strCarpeta)
-                    Catch ex As Exception When Not escucha.IsListening
+                    Catch ex As Exception
+                        ' A lost client, or the listener stopped, which ends the loop.
                     End Try
                 End While
             End Sub)

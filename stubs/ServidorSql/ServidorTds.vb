@@ -88,7 +88,8 @@ Public Class ServidorTds
                 End Select
                 Envia(salida.ToArray())
             Loop
-        Catch ex As IOException
+        Catch ex As Exception
+            ' A broken or unreadable connection ends this session only.
         Finally
             conSqlite.Dispose()
             red.Dispose()
