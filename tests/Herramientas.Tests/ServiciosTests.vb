@@ -58,17 +58,20 @@ Public Class EnviaArchivosEvnezaTests
     End Sub
 
     <Fact>
-    Public Sub EnviarSinBanderaNiForzarNoManda()
+    Public Sub EnviarSinBanderaSoloForzado()
         Dim strBase As String = SucursalConPendientes(False, "A.Evneza")
         Dim strRecibidos As String = IO.Path.Combine(strBase, "Corporativo")
         Dim servicios As Net.HttpListener = IniciaServicios(strRecibidos)
         Try
             Assert.False(New Herramientas.EnviaArchivosEvneza().Enviar(strBase, False))
+            Assert.Empty(IO.Directory.GetFiles(strRecibidos))
+            Assert.True(IO.File.Exists(IO.Path.Combine(strBase, "Pendientes", "A.Evneza")))
+            Call New Herramientas.EnviaArchivosEvneza().Enviar(strBase, True)
         Finally
             servicios.Close()
         End Try
-        Assert.Empty(IO.Directory.GetFiles(strRecibidos))
-        Assert.True(IO.File.Exists(IO.Path.Combine(strBase, "Pendientes", "A.Evneza")))
+        Assert.True(IO.File.Exists(IO.Path.Combine(strRecibidos, "A.Evneza")))
+        Assert.True(IO.File.Exists(IO.Path.Combine(strBase, "Pendientes", "Prueba.Con")))
     End Sub
 
     <Fact>
