@@ -3,7 +3,7 @@ Friend Module BaseDePrueba
     Friend Function BaseNueva() As String
         Dim intPuerto As Integer = ServidorTds.Inicia(0, IO.Path.GetTempFileName())
         Dim strCon As String = "Data Source=127.0.0.1," & intPuerto & ";User ID=sa;Password=sa"
-        Ejecuta(strCon, IO.File.ReadAllText(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Esquema.sql")))
+        Ejecuta(strCon, IO.File.ReadAllText(IO.Path.Combine(IO.Path.GetDirectoryName(Reflection.Assembly.GetExecutingAssembly().Location), "Esquema.sql")))
         Return strCon
     End Function
 

@@ -1,12 +1,13 @@
 ' The head-office tests share the stand-in's port, which the tests' App.config names.
 <Collection("ServiciosCorp")>
 Public Class EnviaArchivosEvnezaTests
-    ' Mono's settings provider reads only the entry program's .config, and the tests' domain has
-    ' none: the tests' App.config is read once here and handed to My.Settings.
+    ' The tests run inside the test host, whose .config My.Settings would read: the tests' own
+    ' App.config is read once here and handed to My.Settings.
     Private Shared ReadOnly boolAppConfig As Boolean = LeeAppConfig()
 
     Private Shared Function LeeAppConfig() As Boolean
-        Dim seccion As Configuration.ClientSettingsSection = Configuration.ConfigurationManager.GetSection("applicationSettings/Herramientas.My.MySettings")
+        Dim mapa As New Configuration.ExeConfigurationFileMap With {.ExeConfigFilename = GetType(EnviaArchivosEvnezaTests).Assembly.Location & ".config"}
+        Dim seccion As Configuration.ClientSettingsSection = Configuration.ConfigurationManager.OpenMappedExeConfiguration(mapa, Configuration.ConfigurationUserLevel.None).GetSection("applicationSettings/Herramientas.My.MySettings")
         Dim ajustes As Configuration.ApplicationSettingsBase = GetType(Herramientas.Utilerias).Assembly.GetType("Herramientas.My.MySettings").GetProperty("Default").GetValue(Nothing)
         For Each ajuste As Configuration.SettingElement In seccion.Settings
             ajustes(ajuste.Name) = ajuste.Value.ValueXml.InnerText
