@@ -641,6 +641,7 @@ Public Class Estructuras
       strFDeposito = ""
       strFDepositoOk = ""
       dblImporteFD = 0
+      dblTarjetasC = 0
       dblValesC = 0
       dblEfectivoC = 0
       dblOtraTR = 0

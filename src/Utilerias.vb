@@ -42,11 +42,10 @@ Public Class Utilerias
             End If
             iSumaTot = iSumaTot + iSuma
         Next
-        ' Rounds the total up to the next ten from its first digit only, which gives the next
-        ' multiple of ten only while the total has two digits. For example, "4567" totals 5 + 6 +
-        ' 1 + 4 = 16, giving 20 - 16 = 4.
-        iDigitoJ = (Convert.ToInt16(iSumaTot.ToString.Trim.Substring(0, 1)) + 1) * 10
-        iDigitoV = iDigitoJ - iSumaTot
+        ' Rounds the total up to the next ten and keeps the difference from 0 to 9. For example,
+        ' "4567" totals 5 + 6 + 1 + 4 = 16, giving 20 - 16 = 4; a total of 20 gives 0.
+        iDigitoJ = (iSumaTot \ 10 + 1) * 10
+        iDigitoV = (iDigitoJ - iSumaTot) Mod 10
         Return iDigitoV
     End Function
 End Class

@@ -52,8 +52,12 @@ Public Class EstructurasTests
         Dim cierre As New Herramientas.Estructuras.CtrlCierre
         cierre.Inicializa()
         cierre.dblImporte = 123.5
+        cierre.dblTarjetasC = 9
         Ejecuta(strCon, cierre.CreaInsert())
         Assert.Equal(123.5, Ejecuta(strCon, "select CC_Importe from R_ControlCierre"))
+        cierre.Inicializa()
+        Ejecuta(strCon, cierre.CreaInsert())
+        Assert.Equal(0.0, CDbl(Ejecuta(strCon, "select CC_TarjetaC from R_ControlCierre where CC_Importe = 0")))
 
         Dim cotizacion As New Herramientas.Estructuras.Cotizacón
         cotizacion.Inicializa()

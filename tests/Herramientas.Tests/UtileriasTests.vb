@@ -18,6 +18,9 @@ Public Class UtileriasTests
     Public Sub CalculaDigitoVCompletaLaDecena()
         Dim objUtilerias As New Herramientas.Utilerias
         Assert.Equal(4, objUtilerias.CalculaDigitoV("4567"))
+        Assert.Equal(0, objUtilerias.CalculaDigitoV("4569"))
+        Assert.Equal(8, objUtilerias.CalculaDigitoV("1"))
+        Assert.Equal(2, objUtilerias.CalculaDigitoV("999999999999"))
         Assert.Throws(Of FormatException)(Function() objUtilerias.CalculaDigitoV("45A7"))
     End Sub
 
