@@ -9,6 +9,7 @@ Public Class Conexiones
         Dim strCnBD As String = ""
 
         strCnBD = mCipher.DeCodifica(srConecta.ReadLine)
+        srConecta.Close()
         Return strCnBD
     End Function
 End Class

@@ -5,30 +5,32 @@ Public Class Distribuye
         Dim strLinea As String
 
         Dim objRead As New System.IO.StreamReader(strArchivo)
-        strLinea = objRead.ReadLine
-        Do While strLinea <> Nothing
-            Dim strDestino As String
-            Dim strDestinoDet As String
-            Dim strDestinoGS As String
-
-            If strLinea.ToUpper.Contains("R_CABTRASPASOS") Then
-                strDestino = "..\BandejaDeSalida\" & strArchivo.Substring(14, 3) & "\CT" & strArchivo.Substring(4, 3) & strArchivo
-                GeneraNewArchivo(strArchivo, strLinea, strDestino)
-            End If
-
-            If strLinea.ToUpper.Contains("R_DETTRASPASOS") Then
-                strDestinoDet = "..\BandejaDeSalida\" & strArchivo.Substring(14, 3) & "\DT" & strArchivo.Substring(4, 3) & strArchivo
-                GeneraNewArchivo(strArchivo, strLinea, strDestinoDet)
-            End If
-
-            If strLinea.ToUpper.Contains("R_TARJETASPROPIAS") Then
-                strDestinoGS = "..\BandejaDeSalida\" & "GS" & strArchivo.Substring(4, 3) & strArchivo
-                GeneraNewArchivo(strArchivo, strLinea, strDestinoGS)
-            End If
+        Try
             strLinea = objRead.ReadLine
-        Loop
+            Do While strLinea IsNot Nothing
+                Dim strDestino As String
+                Dim strDestinoDet As String
+                Dim strDestinoGS As String
 
-        objRead.Close()
+                If strLinea.ToUpper.Contains("R_CABTRASPASOS") Then
+                    strDestino = "..\BandejaDeSalida\" & strArchivo.Substring(14, 3) & "\CT" & strArchivo.Substring(4, 3) & strArchivo
+                    GeneraNewArchivo(strArchivo, strLinea, strDestino)
+                End If
+
+                If strLinea.ToUpper.Contains("R_DETTRASPASOS") Then
+                    strDestinoDet = "..\BandejaDeSalida\" & strArchivo.Substring(14, 3) & "\DT" & strArchivo.Substring(4, 3) & strArchivo
+                    GeneraNewArchivo(strArchivo, strLinea, strDestinoDet)
+                End If
+
+                If strLinea.ToUpper.Contains("R_TARJETASPROPIAS") Then
+                    strDestinoGS = "..\BandejaDeSalida\" & "GS" & strArchivo.Substring(4, 3) & strArchivo
+                    GeneraNewArchivo(strArchivo, strLinea, strDestinoGS)
+                End If
+                strLinea = objRead.ReadLine
+            Loop
+        Finally
+            objRead.Close()
+        End Try
         Return 1
     End Function
 

@@ -52,7 +52,7 @@ Public Class Transaction
             cmdConsulta.CommandText = strSelect2
             Try
                 TipoMov = cmdConsulta.ExecuteScalar()
-                If TipoMov = Nothing Then
+                If TipoMov Is Nothing Then
                     conSQL.Close()
                     Return 0
                 End If
@@ -275,7 +275,7 @@ Public Class Transaction
             cmdConsulta.CommandText = strSelect2
             Try
                 TipoMov = cmdConsulta.ExecuteScalar()
-                If TipoMov = Nothing Then
+                If TipoMov Is Nothing Then
                     If bEstado = False Then
                         conSQL.Close()
                     End If
@@ -354,6 +354,7 @@ Public Class Transaction
             conSQL.Close()
             Return "1"
         Catch
+            conSQL.Close()
             Return "0"
         End Try
 

@@ -7,7 +7,7 @@ Public Class DistribuyeTests
         IO.Directory.CreateDirectory(IO.Path.Combine(strRaiz, "Sucursal"))
         Environment.CurrentDirectory = IO.Path.Combine(strRaiz, "Sucursal")
         Dim strArchivo As String = "TRAS0070000000025.txt"
-        IO.File.WriteAllLines(strArchivo, {"insert into R_CabTraspasos values (1)", "insert into R_Otra values (2)",
+        IO.File.WriteAllLines(strArchivo, {"insert into R_CabTraspasos values (1)", "insert into R_Otra values (2)", "",
                                            "insert into R_DetTraspasos values (3)", "update R_TarjetasPropias set x = 4"})
         Assert.Equal(1, CInt(New Herramientas.Distribuye().DistribuyeMovimiento(strArchivo)))
         Dim strBandeja As String = IO.Path.Combine(strRaiz, "BandejaDeSalida")
