@@ -9,15 +9,15 @@ Public Class Recetas
 
     Public Function GeneraMovimientos(ByVal conRecetas As SqlClient.SqlConnection, ByVal intEmpresa As Integer, ByVal intSuc As Integer, ByVal dtFecha As Date, ByRef strRet As String) As Boolean
 
-        Dim strFechaD, strSelect, strFecha As String
+        Dim strFechaD, strSelect As String
         Dim tblRecetas As DataSet
         Dim transRec As Transaction
         Dim adpReceta As SqlDataAdapter
         Dim adpVentas As SqlDataAdapter
-        Dim dblTransaccion, dblFolio, dblCantidadA, dblCantidadR, dblConsumo As Double
+        Dim dblTransaccion, dblFolio, dblCantidadA, dblConsumo As Double
         Dim rowProductos, rowVentas As DataRow
         Dim movInventarios As Estructuras.Movimiento
-        Dim strClaveProducto, strInsumo, strArchivo, strFileQuery As String
+        Dim strInsumo, strArchivo, strFileQuery As String
         Dim swEscribeSQL As IO.StreamWriter
         Dim ex As Exception
         Dim objUtilerias As Utilerias
@@ -31,7 +31,6 @@ Public Class Recetas
         Try
             tblRecetas.Tables("Tables").Clear()
         Catch ex
-            'pass
         End Try
 
         Try
@@ -61,7 +60,6 @@ Public Class Recetas
         Try
             tblRecetas.Tables("Ventas").Clear()
         Catch ex
-            'pass
         End Try
 
         Try
@@ -99,13 +97,9 @@ Public Class Recetas
         movInventarios.boolVenta = False
         movInventarios.dblTransaccion = dblTransaccion
 
-        strClaveProducto = ""
-        dblCantidadR = 0
         strInsumo = ""
 
         If tblRecetas.Tables("Ventas").Rows.Count > 0 Then
-            strClaveProducto = tblRecetas.Tables("Ventas").Rows(0).Item("DV_ClaveProd").ToString
-            dblCantidadR = Convert.ToDouble(tblRecetas.Tables("Ventas").Rows(0).Item("R_CantidadReq"))
             strInsumo = tblRecetas.Tables("Ventas").Rows(0).Item("R_Componente").ToString
         End If
 
@@ -126,8 +120,6 @@ Public Class Recetas
                 swEscribeSQL.WriteLine(movInventarios.CreaInsert)
 
 
-                strClaveProducto = rowVentas.Item("DV_ClaveProd").ToString
-                dblCantidadR = Convert.ToDouble(rowVentas.Item("R_CantidadReq"))
                 strInsumo = rowVentas.Item("R_Componente").ToString
 
                 dblConsumo = 0
