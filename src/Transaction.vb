@@ -23,8 +23,8 @@ Public Class Transaction
         Dim strUpdate, strSelect, strSelect2, strUpdate2 As String
         Dim ex2 As Exception
 
-        strUpdate = "update R_TabMovCaja set MC_Folio = MC_Folio + 1, MC_Bloqueo = 1, MC_PC = '" & Environment.MachineName.ToString.Trim & "' where isnull(MC_Bloqueo,0) = 0 and " & strCondition
-        strSelect = "select MC_Folio from R_TabMovCaja where MC_Bloqueo = 1 and MC_PC = '" & Environment.MachineName.ToString.Trim & "' and " & strCondition
+        strUpdate = "update R_TabMovCaja set MC_Folio = MC_Folio + 1, MC_Bloqueo = 1, MC_PC = '" & Environment.MachineName.Trim & "' where isnull(MC_Bloqueo,0) = 0 and " & strCondition
+        strSelect = "select MC_Folio from R_TabMovCaja where MC_Bloqueo = 1 and MC_PC = '" & Environment.MachineName.Trim & "' and " & strCondition
 
         For intI = 1 To 5
 
@@ -45,7 +45,7 @@ Public Class Transaction
 
         Next
 
-        strSelect2 = "select MC_Clave from R_TabMovCaja where MC_Bloqueo = 1 and MC_PC = '" & Environment.MachineName.ToString.Trim & "' and " & strCondition
+        strSelect2 = "select MC_Clave from R_TabMovCaja where MC_Bloqueo = 1 and MC_PC = '" & Environment.MachineName.Trim & "' and " & strCondition
         intI = 1
 
         Do
@@ -66,7 +66,7 @@ Public Class Transaction
             intI = intI + 1
         Loop While intI <= 5
 
-        strUpdate2 = "update R_TabMovCaja set MC_Bloqueo = 0, MC_PC = '' where MC_Bloqueo = 1 and MC_PC = '" & Environment.MachineName.ToString.Trim & "'"
+        strUpdate2 = "update R_TabMovCaja set MC_Bloqueo = 0, MC_PC = '' where MC_Bloqueo = 1 and MC_PC = '" & Environment.MachineName.Trim & "'"
         cmdConsulta.CommandText = strUpdate2
         Try
             cmdConsulta.ExecuteScalar()
@@ -117,8 +117,8 @@ Public Class Transaction
 
         dblTransaccion = 0
 
-        strUpdate = "update R_Transaccion set T_Transaccion = T_Transaccion + 1, T_Fecha = getdate(), T_Bloqueo = 1, T_PC = '" & Environment.MachineName.ToString.Trim & "' where isnull(t_bloqueo,0) = 0"
-        strSelect2 = "select T_Transaccion from R_Transaccion where T_Bloqueo = 1 and T_PC = '" & Environment.MachineName.ToString.Trim & "'"
+        strUpdate = "update R_Transaccion set T_Transaccion = T_Transaccion + 1, T_Fecha = getdate(), T_Bloqueo = 1, T_PC = '" & Environment.MachineName.Trim & "' where isnull(t_bloqueo,0) = 0"
+        strSelect2 = "select T_Transaccion from R_Transaccion where T_Bloqueo = 1 and T_PC = '" & Environment.MachineName.Trim & "'"
 
         For intI = 1 To 5
 
@@ -138,7 +138,7 @@ Public Class Transaction
             End If
         Next
 
-        strUpdate2 = "update R_Transaccion set T_Bloqueo = 0, T_PC = '' where T_Bloqueo = 1 and T_PC = '" & Environment.MachineName.ToString.Trim & "'"
+        strUpdate2 = "update R_Transaccion set T_Bloqueo = 0, T_PC = '' where T_Bloqueo = 1 and T_PC = '" & Environment.MachineName.Trim & "'"
         cmdConsulta.CommandText = strUpdate2
         Try
             cmdConsulta.ExecuteScalar()
@@ -188,8 +188,8 @@ Public Class Transaction
         End If
 
         dblFolio = 0
-        strUpdate = "update R_Folios set F_Folio = F_Folio + 1, F_Bloqueo = 1, F_PC = '" & Environment.MachineName.ToString.Trim & "' where isnull(F_bloqueo,0) = 0 and F_Tipo = @Tipo"
-        strSelect2 = "select F_Folio from R_Folios where F_Bloqueo = 1 and F_PC = '" & Environment.MachineName.ToString.Trim & "' and F_Tipo = @Tipo"
+        strUpdate = "update R_Folios set F_Folio = F_Folio + 1, F_Bloqueo = 1, F_PC = '" & Environment.MachineName.Trim & "' where isnull(F_bloqueo,0) = 0 and F_Tipo = @Tipo"
+        strSelect2 = "select F_Folio from R_Folios where F_Bloqueo = 1 and F_PC = '" & Environment.MachineName.Trim & "' and F_Tipo = @Tipo"
 
         For intI = 1 To 5
 
@@ -209,7 +209,7 @@ Public Class Transaction
             End If
         Next
 
-        strUpdate2 = "update R_Folios set F_Bloqueo = 0, F_PC = '' where F_Bloqueo = 1 and F_PC = '" & Environment.MachineName.ToString.Trim & "' and F_Tipo = @Tipo"
+        strUpdate2 = "update R_Folios set F_Bloqueo = 0, F_PC = '' where F_Bloqueo = 1 and F_PC = '" & Environment.MachineName.Trim & "' and F_Tipo = @Tipo"
         cmdConsulta.CommandText = strUpdate2
         Try
             cmdConsulta.ExecuteScalar()
@@ -246,8 +246,8 @@ Public Class Transaction
         Dim strUpdate, strSelect, strSelect2, strUpdate2 As String
         Dim ex2 As Exception
 
-        strUpdate = "update R_TablaMovtos set T_Folio = T_Folio + 1, T_Bloqueo = 1, T_PC = '" & Environment.MachineName.ToString.Trim & "' where (isnull(T_Bloqueo,0) = 0) and " & strCondition
-        strSelect = "select T_Folio from R_TablaMovtos where T_Bloqueo = 1 and T_PC = '" & Environment.MachineName.ToString.Trim & "' and " & strCondition
+        strUpdate = "update R_TablaMovtos set T_Folio = T_Folio + 1, T_Bloqueo = 1, T_PC = '" & Environment.MachineName.Trim & "' where (isnull(T_Bloqueo,0) = 0) and " & strCondition
+        strSelect = "select T_Folio from R_TablaMovtos where T_Bloqueo = 1 and T_PC = '" & Environment.MachineName.Trim & "' and " & strCondition
 
         For intI = 1 To 5
 
@@ -268,7 +268,7 @@ Public Class Transaction
 
         Next
 
-        strSelect2 = "select T_ClaveMov from R_TablaMovtos where T_Bloqueo = 1 and T_PC = '" & Environment.MachineName.ToString.Trim & "' and " & strCondition
+        strSelect2 = "select T_ClaveMov from R_TablaMovtos where T_Bloqueo = 1 and T_PC = '" & Environment.MachineName.Trim & "' and " & strCondition
         intI = 1
 
         Do
@@ -291,7 +291,7 @@ Public Class Transaction
             intI = intI + 1
         Loop While intI <= 5
 
-        strUpdate2 = "update R_TablaMovtos set T_Bloqueo = 0, T_PC = '' where T_Bloqueo = 1 and T_PC = '" & Environment.MachineName.ToString.Trim & "'"
+        strUpdate2 = "update R_TablaMovtos set T_Bloqueo = 0, T_PC = '' where T_Bloqueo = 1 and T_PC = '" & Environment.MachineName.Trim & "'"
         cmdConsulta.CommandText = strUpdate2
         Try
             cmdConsulta.ExecuteScalar()
@@ -308,13 +308,13 @@ Public Class Transaction
         Return dblIdentificador
     End Function
 
-    Private strFolioMov As String
+    Private strTipoMov As String
     Public Property TipoMov() As String
         Get
-            Return strFolioMov
+            Return strTipoMov
         End Get
         Set(ByVal Value As String)
-            strFolioMov = Value
+            strTipoMov = Value
         End Set
     End Property
 
@@ -323,7 +323,6 @@ Public Class Transaction
         Dim cmdConsulta As SqlCommand
         Dim sqlDr As SqlDataReader
         Dim newRow As DataRow
-        Dim i As Integer
 
         Try
             If conSQL.State = ConnectionState.Closed Then
