@@ -22,18 +22,18 @@ Public Class Utilerias
         Dim iSumaTot As Integer = 0
         Dim iSuma As Integer = 0
         Dim iDigitoV As Integer = 0
-        Dim iMas As Integer = 2 '(2 y 1)
-        Dim iDigitoJ As Integer = 0
+        Dim iPeso As Integer = 2 '(2 y 1)
+        Dim iDecena As Integer = 0
         ' Walks the trimmed code from the rightmost digit, weighting the digits 2, 1, 2, 1 and so
         ' on. Any character that is not a digit makes Convert.ToInt16 throw FormatException.
         For xI As Integer = strCadena.Trim.Length - 1 To 0 Step -1
             strCaracter = strCadena.Trim.Substring(xI, 1)
             iCaracter = Convert.ToInt16(strCaracter)
-            iSuma = iCaracter * iMas
-            If iMas = 1 Then
-                iMas = 2
+            iSuma = iCaracter * iPeso
+            If iPeso = 1 Then
+                iPeso = 2
             Else
-                iMas = 1
+                iPeso = 1
             End If
             If iSuma > 9 Then
                 ' A product is at most 9 × 2 = 18, so adding its two digits is enough. For
@@ -44,8 +44,8 @@ Public Class Utilerias
         Next
         ' Rounds the total up to the next ten and keeps the difference from 0 to 9. For example,
         ' "4567" totals 5 + 6 + 1 + 4 = 16, giving 20 - 16 = 4; a total of 20 gives 0.
-        iDigitoJ = (iSumaTot \ 10 + 1) * 10
-        iDigitoV = (iDigitoJ - iSumaTot) Mod 10
+        iDecena = (iSumaTot \ 10 + 1) * 10
+        iDigitoV = (iDecena - iSumaTot) Mod 10
         Return iDigitoV
     End Function
 End Class
